@@ -1,0 +1,51 @@
+Partial Class MainForm
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents beiProgress As DevExpress.XtraBars.BarEditItem
+    Friend WithEvents rpiProgress As DevExpress.XtraEditors.Repository.RepositoryItemProgressBar
+    Friend WithEvents bsiSummary As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents bbiStatusCredit As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgOpenUrl As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgCopyUrl As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgCopyFileName As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgCopyAlt As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgSaveSingle As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiImgRemove As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiHeadingCopySelected As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiHeadingCopyAll As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents popupPages As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents popupImages As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents popupHeadings As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents splitMain As DevExpress.XtraEditors.SplitContainerControl
+    Friend WithEvents grpSettings As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents radSourceMode As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents lblTargetInput As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txtStartUrl As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents btnLocalFolder As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents pnlLeftSpacer As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents grpPageTree As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents treePages As DevExpress.XtraTreeList.TreeList
+    Friend WithEvents colTreeSegment As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents colTreeTitle As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents colTreeChars As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents colTreeImages As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents tabRightPreview As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents tabPageDetail As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents pnlMetaCard As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents lblMetaUrlCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txtMetaUrl As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblMetaTitleCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txtMetaTitle As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblMetaDescCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txtMetaDescription As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblMetaStats As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents splitPageDetail As DevExpress.XtraEditors.SplitContainerControl
+    Friend WithEvents grpHeadings As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents grdHeadings As DevExpress.XtraGrid.GridControl
+    Friend WithEvents gvHeadings As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colHeadingTag As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colHeadingText As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents grpBodyText As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents pnlBodyToolbar As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents chkShowStructuredBody As DevExpress.XtraEditors.CheckEdit
+End Class
