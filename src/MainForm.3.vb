@@ -34,7 +34,7 @@ Partial Public Class MainForm
     Private Function BuildCrawlOptionsFromUi() As CrawlOptions
         ' Index 0 selects HTTP crawling. Any other index selects local scraping.
         Return New CrawlOptions With {
-            .SourceMode = If(radSourceMode.SelectedIndex = 0, ExtractionSourceMode.HttpCrawl, ExtractionSourceMode.LocalCodeScrape),
+            .SourceMode = If(radSourceMode.SelectedIndex = 0, ExtractionSourceMode.OnlineUrl, ExtractionSourceMode.OfflineFolder),
             .StartUrl = txtStartUrl.Text.Trim(),
             .LocalRootFolder = btnLocalFolder.Text.Trim(),
             .DelayMilliseconds = _delayMilliseconds,

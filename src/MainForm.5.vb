@@ -34,7 +34,7 @@ Partial Public Class MainForm
 
         Dim options As CrawlOptions = BuildCrawlOptionsFromUi()
 
-        If options.SourceMode = ExtractionSourceMode.LiveSite Then
+        If options.SourceMode = ExtractionSourceMode.OnlineUrl Then
             Dim normalizedUri As Uri = Nothing
             Dim normalizeError As String = String.Empty
             If Not UrlNormalizer.TryNormalizeStartUrl(options.StartUrl, normalizedUri, normalizeError) Then
@@ -66,7 +66,7 @@ Partial Public Class MainForm
         Dim progress As Progress(Of CrawlProgressInfo) = New Progress(Of CrawlProgressInfo)(AddressOf OnCrawlProgressReported)
 
         Try
-            If options.SourceMode = ExtractionSourceMode.LiveSite Then
+            If options.SourceMode = ExtractionSourceMode.OnlineUrl Then
                 _currentResult = Await _crawlerService.CrawlAsync(options, progress, _cts.Token)
             Else
                 _currentResult = Await _offlineScanner.ScanFolderAsync(options, progress, _cts.Token)

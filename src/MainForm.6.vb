@@ -41,10 +41,10 @@ Partial Public Class MainForm
 
         SetBusyState(True, "救出素材を一括保存しています...")
         _cts = New CancellationTokenSource()
-        Dim primaryProgress = New Progress(Of CrawlProgressInfo)(AddressOf OnCrawlProgress)
+        Dim primaryProgress = New Progress(Of CrawlProgressInfo)(AddressOf OnCrawlProgressReported)
 
         Try
-            ' The Progress instance was created on the UI thread, so OnCrawlProgress callbacks run
+            ' The Progress instance was created on the UI thread, so OnCrawlProgressReported callbacks run
             ' on that thread.
             Await _standardExporter.ExportAsync(_currentResult, outputFolderPath, exportOptions, primaryProgress, _cts.Token)
             SetProgressValue(100)

@@ -40,7 +40,7 @@ Partial Class MainForm
         Me.bbiOpenManual = New DevExpress.XtraBars.BarButtonItem()
         Me.bbiOpenManualToolbar = New DevExpress.XtraBars.BarButtonItem()
         Me.bbiCheckUpdateMenu = New DevExpress.XtraBars.BarButtonItem()
-        Me.bbiOpenSiriusSite = New DevExpress.XtraBars.BarButtonItem()
+        Me.bbiOpenDalrilinSite = New DevExpress.XtraBars.BarButtonItem()
         Me.bbiAbout = New DevExpress.XtraBars.BarButtonItem()
         Me.bbiCheckUpdateToolbar = New DevExpress.XtraBars.BarButtonItem()
         Me.bsiStatus = New DevExpress.XtraBars.BarStaticItem()
@@ -182,7 +182,7 @@ Partial Class MainForm
         Me.barManagerMain.DockControls.Add(Me.barDockControlLeft)
         Me.barManagerMain.DockControls.Add(Me.barDockControlRight)
         Me.barManagerMain.Form = Me
-        Me.barManagerMain.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuFile, Me.mnuEdit, Me.mnuView, Me.mnuHelp, Me.bbiStartCrawl, Me.bbiCancelCrawl, Me.bbiExportAll, Me.bbiChooseOutputFolder, Me.bbiOpenOutputFolder, Me.bbiSettingsMenu, Me.bbiSettingsToolbar, Me.bbiClearResults, Me.bbiExit, Me.bbiCopyBody, Me.bbiCopyPageUrl, Me.bbiCopyRawHtml, Me.bbiOpenPageInBrowser, Me.bbiRemovePage, Me.bbiTabDetail, Me.bbiTabImages, Me.bbiTabInventory, Me.bbiShowRawHtmlLogs, Me.bbiExpandTree, Me.bbiCollapseTree, Me.bbiOpenManual, Me.bbiOpenManualToolbar, Me.bbiCheckUpdateMenu, Me.bbiOpenSiriusSite, Me.bbiAbout, Me.bbiCheckUpdateToolbar, Me.bsiStatus, Me.beiProgress, Me.bsiSummary, Me.bbiStatusCredit, Me.bbiImgOpenUrl, Me.bbiImgCopyUrl, Me.bbiImgCopyFileName, Me.bbiImgCopyAlt, Me.bbiImgSaveSingle, Me.bbiImgRemove, Me.bbiHeadingCopySelected, Me.bbiHeadingCopyAll})
+        Me.barManagerMain.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuFile, Me.mnuEdit, Me.mnuView, Me.mnuHelp, Me.bbiStartCrawl, Me.bbiCancelCrawl, Me.bbiExportAll, Me.bbiChooseOutputFolder, Me.bbiOpenOutputFolder, Me.bbiSettingsMenu, Me.bbiSettingsToolbar, Me.bbiClearResults, Me.bbiExit, Me.bbiCopyBody, Me.bbiCopyPageUrl, Me.bbiCopyRawHtml, Me.bbiOpenPageInBrowser, Me.bbiRemovePage, Me.bbiTabDetail, Me.bbiTabImages, Me.bbiTabInventory, Me.bbiShowRawHtmlLogs, Me.bbiExpandTree, Me.bbiCollapseTree, Me.bbiOpenManual, Me.bbiOpenManualToolbar, Me.bbiCheckUpdateMenu, Me.bbiOpenDalrilinSite, Me.bbiAbout, Me.bbiCheckUpdateToolbar, Me.bsiStatus, Me.beiProgress, Me.bsiSummary, Me.bbiStatusCredit, Me.bbiImgOpenUrl, Me.bbiImgCopyUrl, Me.bbiImgCopyFileName, Me.bbiImgCopyAlt, Me.bbiImgSaveSingle, Me.bbiImgRemove, Me.bbiHeadingCopySelected, Me.bbiHeadingCopyAll})
         Me.barManagerMain.MainMenu = Me.barMainMenu
         Me.barManagerMain.MaxItemId = 45
         Me.barManagerMain.RepositoryItems.AddRange(New DevExpress.XtraEditors.Repository.RepositoryItem() {Me.rpiProgress})
@@ -298,7 +298,7 @@ Partial Class MainForm
         '
         Me.mnuHelp.Caption = "ヘルプ(&H)"
         Me.mnuHelp.Id = 3
-        Me.mnuHelp.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.bbiOpenManual), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiCheckUpdateMenu), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiOpenSiriusSite), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiAbout, True)})
+        Me.mnuHelp.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.bbiOpenManual), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiCheckUpdateMenu), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiOpenDalrilinSite), New DevExpress.XtraBars.LinkPersistInfo(Me.bbiAbout, True)})
         Me.mnuHelp.Name = "mnuHelp"
         '
         'bbiStartCrawl
@@ -481,12 +481,12 @@ Partial Class MainForm
         Me.bbiCheckUpdateMenu.Id = 22
         Me.bbiCheckUpdateMenu.Name = "bbiCheckUpdateMenu"
         '
-        'bbiOpenSiriusSite
+        'bbiOpenDalrilinSite
         '
-        Me.bbiOpenSiriusSite.Caption = "WELDALIA公式サイトを開く"
-        Me.bbiOpenSiriusSite.Hint = "WELDALIA公式サイトをブラウザで開きます"
-        Me.bbiOpenSiriusSite.Id = 23
-        Me.bbiOpenSiriusSite.Name = "bbiOpenSiriusSite"
+        Me.bbiOpenDalrilinSite.Caption = "WELDALIA公式サイトを開く"
+        Me.bbiOpenDalrilinSite.Hint = "WELDALIA公式サイトをブラウザで開きます"
+        Me.bbiOpenDalrilinSite.Id = 23
+        Me.bbiOpenDalrilinSite.Name = "bbiOpenDalrilinSite"
         '
         'bbiAbout
         '
