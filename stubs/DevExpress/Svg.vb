@@ -1,6 +1,4 @@
 ' Stand-in for DevExpress: DevExpress.Utils.Svg.SvgImage, written for this project (see README).
-Imports System.IO
-Imports System.Text
 
 Namespace DevExpress.Utils.Svg
 
@@ -10,12 +8,6 @@ Namespace DevExpress.Utils.Svg
 
         Public Sub New(svgText As String)
             Me.SvgText = If(svgText, String.Empty)
-        End Sub
-
-        Public Sub New(stream As Stream)
-            Using reader As New StreamReader(stream, Encoding.UTF8)
-                SvgText = reader.ReadToEnd()
-            End Using
         End Sub
     End Class
 
