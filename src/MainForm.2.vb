@@ -243,7 +243,7 @@ Partial Public Class MainForm
 
         ' Each length is widened to Long before summing. For example, 30,000 pages of 100,000
         ' characters total 3,000,000,000, which is above Integer.MaxValue of 2,147,483,647.
-        Dim textLen As Long = _currentResult.Pages.Sum(Function(p) CLng(p.TextLength))
+        Dim textLen As Long = _currentResult.Pages.Sum(Function(p) CLng(p.CharacterCount))
         SetSummaryDisplay(String.Format("{0:N0} ページ / 画像 {1:N0} 枚 / {2:N0} 文字",
             _currentResult.Pages.Count,
             _currentResult.UniqueImages.Count,
