@@ -61,8 +61,10 @@ Namespace Utils
                         If g.DpiX > 0 Then dpi = g.DpiX
                     End Using
                 Catch
-                    ' DeviceDpi is used only when CreateGraphics throws.
-                    If form.DeviceDpi > 0 Then dpi = form.DeviceDpi
+                    ' DeviceDpi is used only when CreateGraphics throws. It is bound late because Mono's
+                    ' Control has no DeviceDpi, and an early-bound call stops this whole method there.
+                    Dim lateForm As Object = form
+                    If lateForm.DeviceDpi > 0 Then dpi = lateForm.DeviceDpi
                 End Try
             End If
             ' The result is always positive, so callers can divide by the scale safely.
