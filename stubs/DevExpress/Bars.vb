@@ -450,6 +450,25 @@ Namespace DevExpress.XtraBars
         End Property
     End Class
 
+    ''' <summary>A StatusStrip whose Spring labels get the width the other items leave (Mono would push those out instead).</summary>
+    Friend Class SpringStatusStrip
+        Inherits StatusStrip
+
+        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
+            Dim all = Items.Cast(Of ToolStripItem)().Where(Function(i) i.Available).ToList()
+            Dim springs = all.OfType(Of ToolStripStatusLabel)().Where(Function(l) l.Spring).ToList()
+            If springs.Count > 0 Then
+                Dim used As Integer = all.Except(springs).Sum(Function(i) i.GetPreferredSize(Size.Empty).Width + i.Margin.Horizontal)
+                Dim w As Integer = Math.Max(0, (DisplayRectangle.Width - used) \ springs.Count)
+                For Each l In springs
+                    l.AutoSize = False
+                    If l.Width <> w - l.Margin.Horizontal Then l.Width = Math.Max(0, w - l.Margin.Horizontal)
+                Next
+            End If
+            MyBase.OnLayout(e)
+        End Sub
+    End Class
+
     ''' <summary>A panel the manager puts its strips in (stacked in DockRow order); its height follows theirs.</summary>
     Public Class BarDockControl
         Inherits Panel
@@ -601,7 +620,7 @@ Namespace DevExpress.XtraBars
                 Dim f = TryCast(_form, Form)
                 If f IsNot Nothing AndAlso f.MainMenuStrip Is Nothing Then f.MainMenuStrip = DirectCast(strip, MenuStrip)
             ElseIf bar Is StatusBar Then
-                strip = New StatusStrip() With {.SizingGrip = False}
+                strip = New SpringStatusStrip() With {.SizingGrip = False}
                 place = StripPlace.StatusBar
             Else
                 strip = New ToolStrip() With {.GripStyle = ToolStripGripStyle.Hidden}
@@ -614,8 +633,16 @@ Namespace DevExpress.XtraBars
             strip.ShowItemToolTips = ShowScreenTipsInToolbars OrElse place <> StripPlace.ToolBar
             bar.Strip = strip
             FillItems(strip.Items, bar.LinksPersistInfo.Links, place, place = StripPlace.ToolBar OrElse place = StripPlace.MenuBar)
+            SetDropDownFont(strip.Items, strip.Font)
             Return strip
         End Function
+
+        Private Shared Sub SetDropDownFont(items As ToolStripItemCollection, font As Font)
+            For Each dropDown In items.OfType(Of ToolStripDropDownItem)()
+                dropDown.DropDown.Font = font
+                SetDropDownFont(dropDown.DropDownItems, font)
+            Next
+        End Sub
 
         ''' <summary>Adds one strip item per link (a separator before BeginGroup links). Right-aligned items of
         ''' tool bars and menu bars are added in reverse, since such strips place them from the right edge.</summary>
@@ -682,6 +709,7 @@ Namespace DevExpress.XtraBars
                 old.Dispose()
             Next
             _menu.Items.Clear()
+            If Me.Manager?.Form IsNot Nothing Then _menu.Font = Me.Manager.Form.Font
             BarManager.FillItems(_menu.Items, LinksPersistInfo.Links, StripPlace.DropDown, False, True)
             If _menu.Items.Count > 0 Then _menu.Show(point)
         End Sub

@@ -498,6 +498,11 @@ Namespace DevExpress.XtraEditors
             UpdatePrompt()
         End Sub
 
+        Protected Sub PromptToFront()
+            _prompt.BringToFront()
+            UpdatePrompt()
+        End Sub
+
         Private Sub UpdatePrompt()
             _prompt.Bounds = New Rectangle(Box.Left + 3, Box.Top + 3, Math.Max(0, Box.Width - 6), Math.Max(0, Box.Height - 6))
             _prompt.Visible = _prompt.Text.Length > 0 AndAlso Box.TextLength = 0 AndAlso Not Box.Focused
@@ -540,6 +545,7 @@ Namespace DevExpress.XtraEditors
                 Controls.Add(b)
             Next
             Box.BringToFront()
+            PromptToFront()
         End Sub
 
         Protected Overridable Sub OnButtonClick(e As ButtonPressedEventArgs)
@@ -1042,6 +1048,10 @@ Namespace DevExpress.XtraEditors
         End Function
 
         Protected Overrides Sub OnLayout(levent As LayoutEventArgs)
+            ArrangePanels()
+        End Sub
+
+        Private Sub ArrangePanels()
             Dim p1 As Integer = Panel1Size()
             Dim p2 As Integer = Math.Max(0, Extent - p1)
             If _horizontal Then
@@ -1083,10 +1093,14 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            Panel1.SuspendLayout()
+            Panel2.SuspendLayout()
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
-            PerformLayout()
+            ArrangePanels()
+            Panel1.ResumeLayout(True)
+            Panel2.ResumeLayout(True)
         End Sub
     End Class
 
