@@ -83,7 +83,7 @@ Friend NotInheritable Class Ui
         Return text
     End Function
 
-    ''' <summary>Every item of the window's menus, toolbars and status bar and of its open context menus.</summary>
+    ''' <summary>Every item of the window's menus, toolbars and status bar.</summary>
     Public Shared Function StripItems(form As Form) As List(Of ToolStripItem)
         Dim strips As New List(Of ToolStrip)()
         Dim pending As New Queue(Of Control)({form})
@@ -103,15 +103,10 @@ Friend NotInheritable Class Ui
                          If dropDown IsNot Nothing Then addAll(dropDown.DropDownItems)
                      Next
                  End Sub
-        For Each strip In strips.Concat(OpenContextMenus())
+        For Each strip In strips
             addAll(strip.Items)
         Next
         Return items
-    End Function
-
-    Private Shared Function OpenContextMenus() As IEnumerable(Of ToolStrip)
-        Return Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) f.Controls.OfType(Of ToolStrip)()).
-            Where(Function(s) TypeOf s Is ContextMenuStrip AndAlso s.Visible)
     End Function
 
     Public Shared Function Item(form As Form, caption As String) As ToolStripItem
@@ -125,9 +120,75 @@ Friend NotInheritable Class Ui
         Post(Sub() target.PerformClick())
     End Sub
 
+    ''' <summary>The context menu that the popup shows (the stand-in keeps it in a private field), once it shows.</summary>
+    Private Shared Function ShownMenu(popup As DevExpress.XtraBars.PopupMenu) As ContextMenuStrip
+        Dim menu = DirectCast(GetType(DevExpress.XtraBars.PopupMenu).GetField("_menu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(popup), ContextMenuStrip)
+        WaitUntil(Function() menu.Visible)
+        Return menu
+    End Function
+
+    ''' <summary>The captions of the items that the popup's context menu shows; closes the menu.</summary>
+    Public Shared Function PopupCaptions(popup As DevExpress.XtraBars.PopupMenu) As List(Of String)
+        Dim menu = ShownMenu(popup)
+        Return Run(Function()
+                       Dim captions = menu.Items.OfType(Of ToolStripMenuItem)().Select(Function(i) i.Text).ToList()
+                       menu.Close()
+                       Return captions
+                   End Function)
+    End Function
+
+    ''' <summary>Clicks the item with this caption in the context menu that the popup shows.</summary>
+    Public Shared Sub ClickPopupItem(popup As DevExpress.XtraBars.PopupMenu, caption As String)
+        Dim menu = ShownMenu(popup)
+        Dim target = Run(Function() menu.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = caption))
+        WaitUntil(Function() target.Enabled)
+        Post(Sub()
+                 menu.Close()
+                 target.PerformClick()
+             End Sub)
+    End Sub
+
     ''' <summary>A mouse button released over a control at a point in its coordinates.</summary>
     Public Shared Sub MouseUp(control As Control, button As MouseButtons, location As Point)
         Post(Sub() GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).
                  Invoke(control, New Object() {New MouseEventArgs(button, 1, location.X, location.Y, 0)}))
     End Sub
+
+    ''' <summary>Keys pressed on the window, as the keyboard sends them.</summary>
+    Public Shared Sub PressKeys(form As Form, keys As Keys)
+        Post(Sub() GetType(Form).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).
+                 Invoke(form, New Object() {New Message(), keys}))
+    End Sub
+
+    ''' <summary>A key pressed in a control.</summary>
+    Public Shared Sub KeyDown(control As Control, key As Keys)
+        Post(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).
+                 Invoke(control, New Object() {New KeyEventArgs(key)}))
+    End Sub
+
+    Public Shared Function ClipboardText() As String
+        Return Run(Function() Clipboard.GetText())
+    End Function
+
+    ''' <summary>The real grid under a grid control, and the real tree under the tree list.</summary>
+    Public Shared Function Grid(control As DevExpress.XtraGrid.GridControl) As DataGridView
+        Return DirectCast(control.Controls(0), DataGridView)
+    End Function
+
+    Public Shared Function Tree(control As DevExpress.XtraTreeList.TreeList) As TreeView
+        Return DirectCast(control.Controls(0), TreeView)
+    End Function
+
+    ''' <summary>The centre of a row of a grid, in the grid's coordinates.</summary>
+    Public Shared Function RowPoint(grid As DataGridView, row As Integer) As Point
+        Return Run(Function()
+                       Dim cell = grid.GetCellDisplayRectangle(0, row, False)
+                       Return New Point(cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2)
+                   End Function)
+    End Function
+
+    ''' <summary>The message that the program shows when the desktop can't open a web page or folder.</summary>
+    Public Shared Function AnswerOpenMessage() As String
+        Return AnswerMessage(Utils.AppBranding.ShortName, DialogResult.OK)
+    End Function
 End Class
