@@ -174,4 +174,127 @@ Public Class MainFormJobTests
             Ui.Close(form)
         End Try
     End Sub
+    <Fact>
+    Public Sub Job07_ImagesTabListsPreviewsAndItsMenuCopiesSavesOpensAndRemoves()
+        Dim folder As String = Nothing
+        Dim form = OpenRescued(folder)
+        Try
+            Ui.Click(form, "画像素材一覧＆プレビュー")
+            Dim images = Ui.Grid(form.grdImages)
+            Assert.Equal({"logo.png"}, Column(images, "保存ファイル名"))
+            Assert.True(Ui.Run(Function() form.picPreview.Image IsNot Nothing))
+            Assert.Contains("代替テキスト: ロゴ", Ui.Run(Function() form.lblSelectedImgInfo.Text))
+            Ui.Run(Sub() form.radImageScope.Controls.OfType(Of RadioButton)().First(Function(r) r.Text = "サイト全体の画像すべて").Checked = True)
+            Assert.Equal(2, Ui.Run(Function() images.Rows.Count))
+            Dim photoRow = Column(images, "保存ファイル名").IndexOf("photo.png")
+            Dim photoPath = Path.Combine(folder, "menu", "photo.png")
+
+            For Each copy In {New With {.Caption = "画像URL / パスをコピー", .Expected = "photo.png"},
+                              New With {.Caption = "保存ファイル名をコピー", .Expected = "photo.png"},
+                              New With {.Caption = "代替テキスト (alt) をコピー", .Expected = "料理の写真"}}
+                RightClickRow(images, photoRow)
+                Ui.ClickPopupItem(form.popupImages, copy.Caption)
+                Ui.WaitUntil(Function() Clipboard.GetText() = copy.Expected)
+            Next
+
+            RightClickRow(images, photoRow)
+            Ui.ClickPopupItem(form.popupImages, "元画像URL / ファイルを開く")
+            Assert.Contains(photoPath, Ui.AnswerOpenMessage())
+
+            Dim savedCopy = Path.Combine(folder, "copy.png")
+            RightClickRow(images, photoRow)
+            Ui.ClickPopupItem(form.popupImages, "この画像を個別に保存...")
+            Dim saveDialog = Ui.WaitForDialog("画像素材の個別保存")
+            Ui.Run(Sub()
+                       saveDialog.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "photo.png").Text = savedCopy
+                       saveDialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+                   End Sub)
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "画像を保存しました。")
+            Assert.Equal(File.ReadAllBytes(photoPath), File.ReadAllBytes(savedCopy))
+
+            RightClickRow(images, photoRow)
+            Ui.ClickPopupItem(form.popupImages, "この画像をリストから除外")
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "画像「photo.png」を出力リストから除外しました。")
+            Assert.Equal({"logo.png"}, Column(images, "保存ファイル名"))
+            Assert.Contains("画像 1 枚", Ui.Run(Function() form.bsiSummary.Caption))
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job09_HeadingsMenuCopiesTheSelectedHeadingOrAll()
+        Dim folder As String = Nothing
+        Dim form = OpenRescued(folder)
+        Try
+            Dim headings = Ui.Grid(form.grdHeadings)
+            RightClickRow(headings, 1)
+            Ui.ClickPopupItem(form.popupHeadings, "選択中の見出しをコピー")
+            Ui.WaitUntil(Function() Clipboard.GetText() = "お知らせ")
+            RightClickRow(headings, 2)
+            Ui.ClickPopupItem(form.popupHeadings, "すべての見出し一覧をコピー")
+            Ui.WaitUntil(Function() Clipboard.GetText() = String.Join(Environment.NewLine, "[H1] ようこそ", "　[H2] お知らせ", "　[H2] アクセス"))
+            Assert.Equal("見出し一覧をすべてコピーしました。", Ui.Run(Function() form.bsiStatus.Caption))
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job10_PageActionsCopyOpenAndRemoveTheSelectedPage()
+        Dim folder As String = Nothing
+        Dim form = OpenRescued(folder)
+        Try
+            ChooseTreeNode(form, "food.html")
+            Ui.Click(form, "本文コピー")
+            Ui.WaitUntil(Function() Clipboard.GetText() = form.memBodyText.Text AndAlso Clipboard.GetText().Contains("季節の料理"))
+            Ui.Click(form, "URLをコピー")
+            Ui.WaitUntil(Function() Clipboard.GetText().EndsWith("/menu/food.html"))
+            RightClickTreeNode(form, "food.html")
+            Ui.ClickPopupItem(form.popupPages, "生HTMLをコピー")
+            Ui.WaitUntil(Function() Clipboard.GetText().Contains("<h1>料理メニュー</h1>"))
+            Ui.Click(form, "URLを開く")
+            Assert.Contains(Path.Combine(folder, "menu", "food.html"), Ui.AnswerOpenMessage())
+
+            RightClickTreeNode(form, "empty.html")
+            Ui.ClickPopupItem(form.popupPages, "このページを救出結果から除外")
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "ページ「/empty.html」を救出結果から除外しました。")
+            Dim ledger = Ui.Grid(form.grdInventory)
+            Assert.Equal({"1", "2"}, Column(ledger, "No"))
+            Assert.DoesNotContain("空", Column(ledger, "ページタイトル"))
+            Assert.DoesNotContain(TreeTexts(form), Function(t) t.StartsWith("empty.html"))
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job11_ViewMenuSwitchesTabsShowsTheRawHtmlAndLogWindowAndFoldsTheTree()
+        Dim folder As String = Nothing
+        Dim form = OpenRescued(folder)
+        Try
+            For Each tabCaption In {"画像素材一覧＆プレビュー", "全ページ台帳（CSVプレビュー）", "ページ本文＆見出し構造"}
+                Ui.Click(form, tabCaption)
+                Ui.WaitUntil(Function() form.tabRightPreview.SelectedTabPage.Text = tabCaption)
+            Next
+
+            Ui.Click(form, "ツリーをすべて折りたたむ")
+            Ui.WaitUntil(Function() Not Ui.Tree(form.treePages).Nodes(0).IsExpanded)
+            Ui.Click(form, "ツリーをすべて展開")
+            Ui.WaitUntil(Function() Ui.Tree(form.treePages).Nodes(0).IsExpanded)
+
+            Ui.Click(form, "生HTML・実行ログを表示...")
+            Dim dialog = DirectCast(Ui.WaitForDialog("生HTML・実行ログ - 公開サイト丸ごと救出・引っ越し素材ツール"), RawHtmlLogDialog)
+            Assert.Contains("<title>トップ</title>", Ui.Run(Function() dialog.memRawHtml.Text))
+            Ui.Run(Sub() dialog.btnCopyRawHtml.PerformClick())
+            Assert.Contains("<title>トップ</title>", Ui.ClipboardText())
+            Ui.Run(Sub() dialog.btnCopyLogs.PerformClick())
+            Assert.Equal(Ui.Run(Function() dialog.memLogs.Text), Ui.ClipboardText())
+            Assert.Equal("実行ログをクリップボードへコピーしました。", Ui.Run(Function() dialog.lblCopyStatus.Text))
+            Ui.Run(Sub() dialog.btnClose.PerformClick())
+            Ui.WaitUntil(Function() Not dialog.Visible)
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
 End Class
