@@ -297,4 +297,152 @@ Public Class MainFormJobTests
             Ui.Close(form)
         End Try
     End Sub
+    <Fact>
+    Public Sub Job12_SaveAllWritesThePackageReportsTheCountsAndAsksBeforeOverwriting()
+        Dim folder As String = Nothing
+        Dim output = Path.Combine(Path.GetTempPath(), "srx_out_" & Guid.NewGuid().ToString("N"))
+        Dim form = OpenRescued(folder, output)
+        Try
+            Ui.PressKeys(form, Keys.Control Or Keys.S)
+            Dim report = Ui.AnswerMessage("一括保存完了", DialogResult.Yes)
+            Assert.Contains("・pages\（3 ページ分の本文＆見出し）", report)
+            Assert.Contains("・images\（画像 2 枚を保存）", report)
+            Assert.Contains("・raw_html\", report)
+            Assert.Contains(output, Ui.AnswerOpenMessage())
+            Assert.Equal(3, Directory.GetFiles(Path.Combine(output, "pages"), "*.txt").Length)
+            Assert.Equal(4, File.ReadAllLines(Path.Combine(output, "site_inventory.csv")).Length)
+            Assert.Equal({"logo.png", "photo.png"}, Directory.GetFiles(Path.Combine(output, "images")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+            Assert.Equal(3, Directory.GetFiles(Path.Combine(output, "raw_html")).Length)
+
+            Ui.Click(form, "救出素材を一括保存")
+            Assert.Contains("上書きして保存しますか", Ui.AnswerMessage("出力先の確認", DialogResult.No))
+            Ui.WaitUntil(Function() form.bsiStatus.Caption.StartsWith("一括保存を中止しました。"))
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job13_OutputFolderIsChosenAndOpened()
+        Dim output = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "srx_out_" & Guid.NewGuid().ToString("N"))).FullName
+        Dim form = Ui.OpenMainForm()
+        Try
+            Assert.False(Ui.Run(Function() Ui.Item(form, "出力先を開く").Enabled))
+            SetOutputFolder(form, output)
+            Ui.Click(form, "出力先フォルダを指定...")
+            Dim picker = Ui.WaitForDialog("Browse For Folder")
+            Ui.Run(Sub() picker.DialogResult = DialogResult.OK)
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "出力先フォルダを変更しました。")
+            Ui.PressKeys(form, Keys.Control Or Keys.O)
+            Assert.Contains(output, Ui.AnswerOpenMessage())
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job14_SettingsDialogCarriesBackOkNotCancelResetsToDefaultsAndNeedsAFolder()
+        Dim output = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "srx_out_" & Guid.NewGuid().ToString("N"))).FullName
+        Dim form = Ui.OpenMainForm()
+        Try
+            Dim dialog = OpenSettings(form, "詳細設定...")
+            Ui.Run(Sub()
+                       dialog.spnDelayMs.Value = 500
+                       dialog.spnConcurrency.Value = 3
+                       dialog.spnMaxPages.Value = 10
+                       dialog.chkRespectRobots.Checked = False
+                       dialog.chkDownloadImages.Checked = False
+                       dialog.chkSaveRawHtml.Checked = False
+                       dialog.btnOutputFolder.Text = String.Empty
+                   End Sub)
+            Ui.Post(Sub() dialog.btnOk.PerformClick())
+            Assert.Equal("救出素材の出力先フォルダを指定してください。", Ui.AnswerMessage("入力確認", DialogResult.OK))
+            ' 参照... opens the folder dialog at the folder typed in the box, and OK puts its choice in the box.
+            Ui.Run(Sub() dialog.btnOutputFolder.Text = output)
+            Ui.Post(Sub() dialog.btnOutputFolder.Controls.OfType(Of Button)().Single().PerformClick())
+            Dim picker = Ui.WaitForDialog("Browse For Folder")
+            Ui.Run(Sub() dialog.btnOutputFolder.Text = String.Empty)
+            Ui.Run(Sub() picker.DialogResult = DialogResult.OK)
+            Ui.WaitUntil(Function() dialog.btnOutputFolder.Text.TrimEnd("/"c) = output)
+            Ui.Run(Sub() dialog.btnOk.PerformClick())
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "詳細設定を更新しました。")
+
+            Dim shown = Function(d As SettingsDialog) Ui.Run(Function() String.Join("|", d.DelayMilliseconds, d.MaxConcurrency, d.MaxPages, d.RespectRobotsTxt, d.DownloadImages, d.SaveRawHtml, d.OutputFolder))
+            dialog = OpenSettings(form, "詳細設定")
+            Assert.Equal($"500|3|10|False|False|False|{output}", shown(dialog))
+            Ui.Run(Sub() dialog.btnResetDefaults.PerformClick())
+            Dim defaultFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "SiteRescueOutput_" & Date.Now.ToString("yyyyMMdd"))
+            Assert.Equal($"300|2|200|True|True|True|{defaultFolder}", shown(dialog))
+            Ui.Run(Sub() dialog.btnCancel.PerformClick())
+            Ui.WaitUntil(Function() Not dialog.Visible)
+
+            dialog = OpenSettings(form, "詳細設定")
+            Assert.Equal($"500|3|10|False|False|False|{output}", shown(dialog))
+            Ui.Run(Sub() dialog.btnCancel.PerformClick())
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job15_ClearResultsEmptiesTheViews()
+        Dim folder As String = Nothing
+        Dim form = OpenRescued(folder)
+        Try
+            Ui.Click(form, "結果クリア")
+            Ui.WaitUntil(Function() form.bsiStatus.Caption = "抽出結果をクリアしました。")
+            Assert.Empty(TreeTexts(form))
+            Assert.Equal(0, Ui.Run(Function() Ui.Grid(form.grdInventory).Rows.Count))
+            Assert.Equal({"0 ページ / 画像 0 枚 / 0 文字", "", "False"}, Ui.Run(Function() {form.bsiSummary.Caption, form.txtMetaTitle.Text, Ui.Item(form, "救出素材を一括保存").Enabled.ToString()}))
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job16_HelpOpensTheManualLatestVersionOfficialSiteAndAbout()
+        Dim form = Ui.OpenMainForm()
+        Try
+            Ui.Click(form, "オンラインマニュアルを開く")
+            Assert.Contains(AppBranding.OnlineManualUrl, Ui.AnswerOpenMessage())
+            Ui.Click(form, "オンラインマニュアル")
+            Assert.Contains(AppBranding.OnlineManualUrl, Ui.AnswerOpenMessage())
+            Ui.Click(form, "最新版を確認")
+            Assert.Contains(AppBranding.LatestVersionUrl, Ui.AnswerOpenMessage())
+            Ui.Click(form, "WELDALIA公式サイトを開く")
+            Assert.Contains(AppBranding.DalrilinOfficialUrl, Ui.AnswerOpenMessage())
+
+            Dim credit = Ui.Run(Function() Ui.StripItems(form).First(Function(i) TypeOf i.Owner Is StatusStrip AndAlso i.Text.StartsWith("提供：")))
+            Dim raise = Sub(name As String) Ui.Run(Sub() GetType(ToolStripItem).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(credit, {EventArgs.Empty}))
+            raise("OnMouseEnter")
+            Assert.Equal(Cursors.Hand, Ui.Run(Function() form.Cursor))
+            raise("OnMouseLeave")
+            Assert.Equal(Cursors.Default, Ui.Run(Function() form.Cursor))
+            Ui.Post(Sub() credit.PerformClick())
+            Assert.Contains(AppBranding.DalrilinOfficialUrl, Ui.AnswerOpenMessage())
+
+            Ui.Click(form, "バージョン情報")
+            Dim about = DirectCast(Ui.WaitForDialog("バージョン情報 - 公開サイト丸ごと救出・引っ越し素材ツール"), AboutForm)
+            Assert.StartsWith("バージョン ", Ui.Run(Function() about.lblVersion.Text))
+            Ui.Post(Sub() about.btnCheckLatest.PerformClick())
+            Assert.Contains(AppBranding.LatestVersionUrl, Ui.AnswerOpenMessage())
+            Ui.Post(Sub() about.btnOfficialSite.PerformClick())
+            Assert.Contains(AppBranding.DalrilinOfficialUrl, Ui.AnswerOpenMessage())
+            Ui.Run(Sub() about.btnClose.PerformClick())
+            Ui.WaitUntil(Function() Not about.Visible)
+        Finally
+            Ui.Close(form)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job17_ExitClosesTheWindowAndSavesItsBounds()
+        File.Delete(FormLocationHelper.GetPlacementFilePath())
+        Dim form = Ui.OpenMainForm()
+        Ui.Run(Sub() form.Bounds = New Rectangle(20, 20, 800, 600))
+        Ui.Click(form, "ファイル(&F)")
+        Ui.Click(form, "終了(&X)")
+        Ui.WaitUntil(Function() form.IsDisposed OrElse Not form.Visible)
+        Assert.Contains("<LogicalWidth>800</LogicalWidth>", File.ReadAllText(FormLocationHelper.GetPlacementFilePath()))
+    End Sub
 End Class

@@ -4,6 +4,9 @@ Imports SiteRescueExtractor.Utils
 Public Class StartJobTests
     ''' <summary>Starts the program as its start command does, on a thread of its own, and returns its window.</summary>
     Private Shared Function StartProgram(ByRef programThread As Thread) As MainForm
+        ' Mono marshals async continuations of every UI thread through the first one that made a
+        ' window; that must be the other tests' UI thread, which outlives this program's thread.
+        Ui.Run(Sub() Application.DoEvents())
         programThread = New Thread(AddressOf Program.Main)
         programThread.SetApartmentState(ApartmentState.STA)
         programThread.Start()
