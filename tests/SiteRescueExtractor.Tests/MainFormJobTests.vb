@@ -55,6 +55,19 @@ Public Class MainFormJobTests
         Ui.WaitUntil(Function() form.bsiStatus.Caption = "詳細設定を更新しました。")
     End Sub
 
+    ''' <summary>
+    ''' 参照... opens the folder dialog at the folder typed in the box (Mono's dialog can't be steered to
+    ''' another one), and OK puts the dialog's choice back in the box, which the test empties meanwhile.
+    ''' </summary>
+    Private Shared Sub PickFolderWithBrowseButton(box As DevExpress.XtraEditors.ButtonEdit, folder As String)
+        Ui.Run(Sub() box.Text = folder)
+        Ui.Post(Sub() box.Controls.OfType(Of Button)().Single().PerformClick())
+        Dim picker = Ui.WaitForDialog("Browse For Folder")
+        Ui.Run(Sub() box.Text = String.Empty)
+        Ui.Run(Sub() picker.DialogResult = DialogResult.OK)
+        Ui.WaitUntil(Function() box.Text.TrimEnd("/"c) = folder)
+    End Sub
+
     Private Shared Function TreeTexts(form As MainForm) As List(Of String)
         Return Ui.Run(Function()
                           Dim texts As New List(Of String)()
@@ -130,13 +143,7 @@ Public Class MainFormJobTests
             Ui.Click(form, "救出を開始")
             Assert.Contains("ローカルフォルダが見つかりません", Ui.AnswerMessage("入力確認", DialogResult.OK))
 
-            ' 参照... opens the folder dialog at the folder typed in the box, and OK puts its choice in the box.
-            Ui.Run(Sub() form.btnLocalFolder.Text = folder)
-            Ui.Post(Sub() form.btnLocalFolder.Controls.OfType(Of Button)().Single().PerformClick())
-            Dim picker = Ui.WaitForDialog("Browse For Folder")
-            Ui.Run(Sub() form.btnLocalFolder.Text = String.Empty)
-            Ui.Run(Sub() picker.DialogResult = DialogResult.OK)
-            Ui.WaitUntil(Function() form.btnLocalFolder.Text.TrimEnd("/"c) = folder)
+            PickFolderWithBrowseButton(form.btnLocalFolder, folder)
 
             Ui.Click(form, "救出を開始")
             Ui.WaitUntil(Function() form.bsiStatus.Caption.StartsWith("救出が完了しました"))
@@ -357,13 +364,7 @@ Public Class MainFormJobTests
                    End Sub)
             Ui.Post(Sub() dialog.btnOk.PerformClick())
             Assert.Equal("救出素材の出力先フォルダを指定してください。", Ui.AnswerMessage("入力確認", DialogResult.OK))
-            ' 参照... opens the folder dialog at the folder typed in the box, and OK puts its choice in the box.
-            Ui.Run(Sub() dialog.btnOutputFolder.Text = output)
-            Ui.Post(Sub() dialog.btnOutputFolder.Controls.OfType(Of Button)().Single().PerformClick())
-            Dim picker = Ui.WaitForDialog("Browse For Folder")
-            Ui.Run(Sub() dialog.btnOutputFolder.Text = String.Empty)
-            Ui.Run(Sub() picker.DialogResult = DialogResult.OK)
-            Ui.WaitUntil(Function() dialog.btnOutputFolder.Text.TrimEnd("/"c) = output)
+            PickFolderWithBrowseButton(dialog.btnOutputFolder, output)
             Ui.Run(Sub() dialog.btnOk.PerformClick())
             Ui.WaitUntil(Function() form.bsiStatus.Caption = "詳細設定を更新しました。")
 
