@@ -517,7 +517,7 @@ Namespace DevExpress.XtraBars
         Public Property MaxItemId As Integer
         Public Property MainMenu As Bar
         Public Property StatusBar As Bar
-        Public ReadOnly Property Bars As New BarList(Me)
+        Public ReadOnly Property Bars As New List(Of Bar)()
         Public ReadOnly Property Items As New BarItemList(Me)
         Public ReadOnly Property DockControls As New List(Of BarDockControl)
         Public ReadOnly Property RepositoryItems As New List(Of RepositoryItem)
@@ -540,20 +540,6 @@ Namespace DevExpress.XtraBars
                 End If
             End Set
         End Property
-
-        Public Class BarList
-            Inherits List(Of Bar)
-
-            Private ReadOnly _owner As BarManager
-
-            Friend Sub New(owner As BarManager)
-                _owner = owner
-            End Sub
-
-            Public Shadows Sub AddRange(bars As Bar())
-                MyBase.AddRange(bars)
-            End Sub
-        End Class
 
         Public Class BarItemList
             Inherits List(Of BarItem)

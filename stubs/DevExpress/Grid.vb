@@ -139,16 +139,6 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property Width As Integer = 75
     End Class
 
-    Public Class GridColumnCollection
-        Inherits Collection(Of GridColumn)
-
-        Public Sub AddRange(columns As GridColumn())
-            For Each c In columns
-                Add(c)
-            Next
-        End Sub
-    End Class
-
 End Namespace
 
 Namespace DevExpress.XtraGrid.Views.Base
@@ -247,7 +237,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private _focused As Integer = InvalidRowHandle
         Private _syncing As Boolean
 
-        Public ReadOnly Property Columns As New GridColumnCollection()
+        Public ReadOnly Property Columns As New List(Of GridColumn)()
         Public ReadOnly Property OptionsBehavior As New GridOptionsBehavior()
         Public ReadOnly Property OptionsDetail As New GridOptionsDetail()
         Public ReadOnly Property OptionsFind As New GridOptionsFind()

@@ -79,7 +79,7 @@ Namespace DevExpress.XtraTreeList
             AddHandler Inner.MouseUp, Sub(s, e) OnMouseUp(e)
         End Sub
 
-        Public ReadOnly Property Columns As New TreeListColumnCollection()
+        Public ReadOnly Property Columns As New List(Of TreeListColumn)()
         Public ReadOnly Property Nodes As New TreeListNodes()
         Public Property KeyFieldName As String = String.Empty
         Public Property ParentFieldName As String = String.Empty
@@ -266,16 +266,6 @@ Namespace DevExpress.XtraTreeList.Columns
         Public Property Visible As Boolean
         Public Property VisibleIndex As Integer = -1
         Public Property Width As Integer = 75
-    End Class
-
-    Public Class TreeListColumnCollection
-        Inherits Collection(Of TreeListColumn)
-
-        Public Sub AddRange(columns As TreeListColumn())
-            For Each c In columns
-                Add(c)
-            Next
-        End Sub
     End Class
 
 End Namespace
