@@ -68,21 +68,6 @@ Public Class MainFormJobTests
         Ui.WaitUntil(Function() box.Text.TrimEnd("/"c) = folder)
     End Sub
 
-    Private Shared Function TreeTexts(form As MainForm) As List(Of String)
-        Return Ui.Run(Function()
-                          Dim texts As New List(Of String)()
-                          Dim walk As Action(Of TreeNodeCollection) = Nothing
-                          walk = Sub(nodes)
-                                     For Each node As TreeNode In nodes
-                                         texts.Add(node.Text)
-                                         walk(node.Nodes)
-                                     Next
-                                 End Sub
-                          walk(Ui.Tree(form.treePages).Nodes)
-                          Return texts
-                      End Function)
-    End Function
-
     Private Shared Sub ChooseTreeNode(form As MainForm, textStart As String)
         Ui.Run(Sub()
                    Dim tree = Ui.Tree(form.treePages)
@@ -99,13 +84,6 @@ Public Class MainFormJobTests
         Dim point = Ui.Run(Function() New Point(tree.SelectedNode.Bounds.X + 2, tree.SelectedNode.Bounds.Y + 2))
         Ui.MouseUp(tree, MouseButtons.Right, point)
     End Sub
-
-    Private Shared Function Column(grid As DataGridView, caption As String) As List(Of String)
-        Return Ui.Run(Function()
-                          Dim index = grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = caption).Index
-                          Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(index).Value)).ToList()
-                      End Function)
-    End Function
 
     Private Shared Sub RightClickRow(grid As DataGridView, row As Integer)
         Ui.MouseUp(grid, MouseButtons.Right, Ui.RowPoint(grid, row))
@@ -148,7 +126,7 @@ Public Class MainFormJobTests
             Ui.Click(form, "救出を開始")
             Ui.WaitUntil(Function() form.bsiStatus.Caption.StartsWith("救出が完了しました"))
             Dim ledger = Ui.Grid(form.grdInventory)
-            Assert.True(New HashSet(Of String)(Column(ledger, "ページタイトル")).SetEquals({"トップ", "料理", "空"}))
+            Assert.True(New HashSet(Of String)(Ui.Column(ledger, "ページタイトル")).SetEquals({"トップ", "料理", "空"}))
             Ui.Run(Sub() form.radImageScope.Controls.OfType(Of RadioButton)().First(Function(r) r.Text = "サイト全体の画像すべて").Checked = True)
             Assert.Equal(2, Ui.Run(Function() Ui.Grid(form.grdImages).Rows.Count))
         Finally
@@ -165,7 +143,7 @@ Public Class MainFormJobTests
             Assert.Equal({"料理", ""}, Ui.Run(Function() {form.txtMetaTitle.Text, form.txtMetaDescription.Text}))
             Assert.Contains("/menu/food.html", Ui.Run(Function() form.txtMetaUrl.Text))
             Assert.StartsWith("大見出し：料理メニュー", Ui.Run(Function() form.lblMetaStats.Text))
-            Assert.Equal({"[H1] 料理メニュー"}, Column(Ui.Grid(form.grdHeadings), "見出しテキスト"))
+            Assert.Equal({"[H1] 料理メニュー"}, Ui.Column(Ui.Grid(form.grdHeadings), "見出しテキスト"))
             Assert.Contains("[H1]", Ui.Run(Function() form.memBodyText.Text))
             Ui.Run(Sub() form.chkShowStructuredBody.Checked = False)
             Dim plain = Ui.Run(Function() form.memBodyText.Text)
@@ -174,7 +152,7 @@ Public Class MainFormJobTests
 
             Ui.Click(form, "全ページ台帳（CSVプレビュー）")
             Dim ledger = Ui.Grid(form.grdInventory)
-            Dim emptyRow = Column(ledger, "ページタイトル").IndexOf("空")
+            Dim emptyRow = Ui.Column(ledger, "ページタイトル").IndexOf("空")
             Ui.Run(Sub() ledger.CurrentCell = ledger.Rows(emptyRow).Cells(0))
             Assert.Equal({"空", ""}, Ui.Run(Function() {form.txtMetaTitle.Text, form.memBodyText.Text}))
         Finally
@@ -188,12 +166,12 @@ Public Class MainFormJobTests
         Try
             Ui.Click(form, "画像素材一覧＆プレビュー")
             Dim images = Ui.Grid(form.grdImages)
-            Assert.Equal({"logo.png"}, Column(images, "保存ファイル名"))
+            Assert.Equal({"logo.png"}, Ui.Column(images, "保存ファイル名"))
             Assert.True(Ui.Run(Function() form.picPreview.Image IsNot Nothing))
             Assert.Contains("代替テキスト: ロゴ", Ui.Run(Function() form.lblSelectedImgInfo.Text))
             Ui.Run(Sub() form.radImageScope.Controls.OfType(Of RadioButton)().First(Function(r) r.Text = "サイト全体の画像すべて").Checked = True)
             Assert.Equal(2, Ui.Run(Function() images.Rows.Count))
-            Dim photoRow = Column(images, "保存ファイル名").IndexOf("photo.png")
+            Dim photoRow = Ui.Column(images, "保存ファイル名").IndexOf("photo.png")
             Dim photoPath = Path.Combine(folder, "menu", "photo.png")
 
             For Each copy In {New With {.Caption = "画像URL / パスをコピー", .Expected = "photo.png"},
@@ -222,7 +200,7 @@ Public Class MainFormJobTests
             RightClickRow(images, photoRow)
             Ui.ClickPopupItem(form.popupImages, "この画像をリストから除外")
             Ui.WaitUntil(Function() form.bsiStatus.Caption = "画像「photo.png」を出力リストから除外しました。")
-            Assert.Equal({"logo.png"}, Column(images, "保存ファイル名"))
+            Assert.Equal({"logo.png"}, Ui.Column(images, "保存ファイル名"))
             Assert.Contains("画像 1 枚", Ui.Run(Function() form.bsiSummary.Caption))
         Finally
             Ui.Close(form)
@@ -267,9 +245,9 @@ Public Class MainFormJobTests
             Ui.ClickPopupItem(form.popupPages, "このページを救出結果から除外")
             Ui.WaitUntil(Function() form.bsiStatus.Caption = "ページ「/empty.html」を救出結果から除外しました。")
             Dim ledger = Ui.Grid(form.grdInventory)
-            Assert.Equal({"1", "2"}, Column(ledger, "No"))
-            Assert.DoesNotContain("空", Column(ledger, "ページタイトル"))
-            Assert.DoesNotContain(TreeTexts(form), Function(t) t.StartsWith("empty.html"))
+            Assert.Equal({"1", "2"}, Ui.Column(ledger, "No"))
+            Assert.DoesNotContain("空", Ui.Column(ledger, "ページタイトル"))
+            Assert.DoesNotContain(Ui.TreeTexts(form.treePages), Function(t) t.StartsWith("empty.html"))
         Finally
             Ui.Close(form)
         End Try
@@ -392,7 +370,7 @@ Public Class MainFormJobTests
         Try
             Ui.Click(form, "結果クリア")
             Ui.WaitUntil(Function() form.bsiStatus.Caption = "抽出結果をクリアしました。")
-            Assert.Empty(TreeTexts(form))
+            Assert.Empty(Ui.TreeTexts(form.treePages))
             Assert.Equal(0, Ui.Run(Function() Ui.Grid(form.grdInventory).Rows.Count))
             Assert.Equal({"0 ページ / 画像 0 枚 / 0 文字", "", "False"}, Ui.Run(Function() {form.bsiSummary.Caption, form.txtMetaTitle.Text, Ui.Item(form, "救出素材を一括保存").Enabled.ToString()}))
         Finally

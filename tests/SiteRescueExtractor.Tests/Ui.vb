@@ -179,6 +179,30 @@ Friend NotInheritable Class Ui
         Return DirectCast(control.Controls(0), TreeView)
     End Function
 
+    ''' <summary>The texts a grid column shows, top to bottom.</summary>
+    Public Shared Function Column(grid As DataGridView, caption As String) As List(Of String)
+        Return Run(Function()
+                       Dim index = grid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.HeaderText = caption).Index
+                       Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(index).Value)).ToList()
+                   End Function)
+    End Function
+
+    ''' <summary>The texts of all the tree's nodes, depth first.</summary>
+    Public Shared Function TreeTexts(treeList As DevExpress.XtraTreeList.TreeList) As List(Of String)
+        Return Run(Function()
+                       Dim texts As New List(Of String)()
+                       Dim walk As Action(Of TreeNodeCollection) = Nothing
+                       walk = Sub(nodes)
+                                  For Each node As TreeNode In nodes
+                                      texts.Add(node.Text)
+                                      walk(node.Nodes)
+                                  Next
+                              End Sub
+                       walk(Tree(treeList).Nodes)
+                       Return texts
+                   End Function)
+    End Function
+
     ''' <summary>The centre of a row of a grid, in the grid's coordinates.</summary>
     Public Shared Function RowPoint(grid As DataGridView, row As Integer) As Point
         Return Run(Function()
