@@ -13,16 +13,24 @@ Friend NotInheritable Class Ui
     Private Shared Function StartUiThread() As Control
         Dim ready As New ManualResetEventSlim()
         Dim holder As Control = Nothing
+        Dim failure As Exception = Nothing
         Dim uiThread As New Thread(Sub()
-                                       holder = New Control()
-                                       holder.CreateControl()
-                                       ready.Set()
-                                       Application.Run()
+                                       Try
+                                           holder = New Control()
+                                           holder.CreateControl()
+                                       Catch ex As Exception
+                                           failure = ex
+                                       Finally
+                                           ready.Set()
+                                       End Try
+                                       If failure Is Nothing Then Application.Run()
                                    End Sub)
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.IsBackground = True
         uiThread.Start()
-        ready.Wait()
+        If Not ready.Wait(TimeSpan.FromSeconds(60)) OrElse failure IsNot Nothing Then
+            Throw New InvalidOperationException("the UI thread could not start on the display", failure)
+        End If
         Return holder
     End Function
 
