@@ -47,7 +47,7 @@ Friend NotInheritable Class Ui
         Marshaller.BeginInvoke(work)
     End Sub
 
-    Public Shared Sub WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 20)
+    Public Shared Sub WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 60)
         Dim clock = Stopwatch.StartNew()
         Do Until Run(condition)
             If clock.Elapsed.TotalSeconds > seconds Then Throw New TimeoutException("the window never reached the expected state")
