@@ -541,6 +541,8 @@ Namespace DevExpress.XtraEditors
                 Dim b As New Button With {.Text = eb.DisplayText(), .Enabled = eb.Enabled, .Dock = If(eb.IsLeft, DockStyle.Left, DockStyle.Right), .Tag = eb}
                 b.Width = If(eb.Width > 0, eb.Width, TextRenderer.MeasureText(b.Text, b.Font).Width + 16)
                 AddHandler b.Click, Sub(s, e) OnButtonClick(New ButtonPressedEventArgs(captured))
+                ' Mono draws no caption on a button lower than its font needs, as this one is once scaled.
+                AddHandler b.Paint, Sub(s, e) If b.ClientSize.Height < b.Font.Height + 8 Then TextRenderer.DrawText(e.Graphics, b.Text, b.Font, b.ClientRectangle, b.ForeColor)
                 _buttons.Add(b)
                 Controls.Add(b)
             Next
