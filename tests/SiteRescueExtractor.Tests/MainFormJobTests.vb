@@ -416,8 +416,8 @@ Public Class MainFormJobTests
 
     <Fact>
     Public Sub Job17_ExitClosesTheWindowAndSavesItsBounds()
-        File.Delete(FormLocationHelper.GetPlacementFilePath())
         Dim form = Ui.OpenMainForm()
+        File.Delete(FormLocationHelper.GetPlacementFilePath())
         Ui.Run(Sub() form.Bounds = New Rectangle(20, 20, 800, 600))
         Ui.Click(form, "ファイル(&F)")
         Ui.Click(form, "終了(&X)")

@@ -4,9 +4,6 @@ Imports SiteRescueExtractor.Utils
 Public Class StartJobTests
     ''' <summary>Starts the program as its start command does, on a thread of its own, and returns its window.</summary>
     Private Shared Function StartProgram(ByRef programThread As Thread) As MainForm
-        ' Mono marshals async continuations of every UI thread through the first one that made a
-        ' window; that must be the other tests' UI thread, which outlives this program's thread.
-        Ui.Run(Sub() Application.DoEvents())
         programThread = New Thread(AddressOf Program.Main)
         programThread.SetApartmentState(ApartmentState.STA)
         programThread.Start()
@@ -21,6 +18,9 @@ Public Class StartJobTests
 
     <Fact>
     Public Sub Job01_MainWindowOpensAndRestoresTheBoundsSavedOnClose()
+        ' Mono marshals async continuations of every UI thread through the first one that made a
+        ' window; that must be the other tests' UI thread, which outlives this program's thread.
+        Ui.Run(Sub() Application.DoEvents())
         File.Delete(FormLocationHelper.GetPlacementFilePath())
         Dim programThread As Thread = Nothing
         Dim window = StartProgram(programThread)

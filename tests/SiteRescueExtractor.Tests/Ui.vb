@@ -11,6 +11,8 @@ Friend NotInheritable Class Ui
     Private Shared ReadOnly Marshaller As Control = StartUiThread()
 
     Private Shared Function StartUiThread() As Control
+        ' The windows' saved bounds go to a folder of the tests' own, not to the user's.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", IO.Path.Combine(IO.Path.GetTempPath(), "srx_tests_data"))
         Dim ready As New ManualResetEventSlim()
         Dim holder As Control = Nothing
         Dim failure As Exception = Nothing
