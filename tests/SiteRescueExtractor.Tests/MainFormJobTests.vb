@@ -133,6 +133,7 @@ Public Class MainFormJobTests
             Ui.Close(form)
         End Try
     End Sub
+
     <Fact>
     Public Sub Job06_ChoosingAPageShowsItsDetailsAndTheCheckboxSwitchesTheBodyText()
         Dim folder As String = Nothing
@@ -159,6 +160,7 @@ Public Class MainFormJobTests
             Ui.Close(form)
         End Try
     End Sub
+
     <Fact>
     Public Sub Job07_ImagesTabListsPreviewsAndItsMenuCopiesSavesOpensAndRemoves()
         Dim folder As String = Nothing
@@ -282,6 +284,7 @@ Public Class MainFormJobTests
             Ui.Close(form)
         End Try
     End Sub
+
     <Fact>
     Public Sub Job12_SaveAllWritesThePackageReportsTheCountsAndAsksBeforeOverwriting()
         Dim folder As String = Nothing
