@@ -628,8 +628,11 @@ Namespace DevExpress.XtraEditors
 
         Public ReadOnly Property Properties As RepositoryItemSpinEdit
 
+        ''' <summary>A number typed into the box is taken in, clamped to the range, when Value is read.</summary>
         Public Property Value As Decimal
             Get
+                Dim typed As Decimal
+                If Not Properties.IsInitializing AndAlso Decimal.TryParse(_spin.Text, typed) Then Me.Value = typed
                 Return _value
             End Get
             Set(v As Decimal)
@@ -640,7 +643,7 @@ Namespace DevExpress.XtraEditors
 
         Public Property EditValue As Object
             Get
-                Return _value
+                Return Value
             End Get
             Set(v As Object)
                 Value = If(v Is Nothing, 0D, Convert.ToDecimal(v))

@@ -337,7 +337,7 @@ Public Class MainFormJobTests
             Ui.Run(Sub()
                        dialog.spnDelayMs.Value = 500
                        dialog.spnConcurrency.Value = 3
-                       dialog.spnMaxPages.Value = 10
+                       dialog.spnMaxPages.Controls(0).Text = "10"
                        dialog.chkRespectRobots.Checked = False
                        dialog.chkDownloadImages.Checked = False
                        dialog.chkSaveRawHtml.Checked = False
