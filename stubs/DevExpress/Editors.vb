@@ -632,7 +632,7 @@ Namespace DevExpress.XtraEditors
         Public Property Value As Decimal
             Get
                 Dim typed As Decimal
-                If Not Properties.IsInitializing AndAlso Decimal.TryParse(_spin.Text, typed) Then Me.Value = typed
+                If Not Properties.IsInitializing AndAlso Decimal.TryParse(_spin.Text, typed) AndAlso typed <> _value Then Me.Value = typed
                 Return _value
             End Get
             Set(v As Decimal)
