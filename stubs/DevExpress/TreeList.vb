@@ -157,9 +157,7 @@ Namespace DevExpress.XtraTreeList
         End Sub
 
         Private Shared Function ReadKey(record As Object, fieldName As String) As String
-            If record Is Nothing OrElse String.IsNullOrEmpty(fieldName) Then Return String.Empty
-            Dim prop As PropertyDescriptor = TypeDescriptor.GetProperties(record).Find(fieldName, False)
-            Return If(prop Is Nothing, String.Empty, If(Convert.ToString(prop.GetValue(record)), String.Empty))
+            Return New FormatInfo().FormatField(record, fieldName)
         End Function
 
         Private Function NodeText(record As Object) As String
