@@ -182,6 +182,9 @@ Partial Public Class MainForm
             Return
         End If
 
+        ' Rebinding refocuses a row, and its focus handler overwrites _selectedPage, so the page to
+        ' keep is taken first.
+        Dim keptPage As PageAsset = _selectedPage
         Dim treeList As List(Of PageAsset) = UrlNormalizer.BuildTreeBindableList(_currentResult.Pages)
 
         treePages.BeginUpdate()
@@ -198,8 +201,8 @@ Partial Public Class MainForm
 
         ' The current selection is kept only if that same page is still in the result. Otherwise
         ' the first page is shown when allowed, or the detail card and image grid are cleared.
-        If _selectedPage IsNot Nothing AndAlso _currentResult.Pages.Contains(_selectedPage) Then
-            DisplaySelectedPage(_selectedPage)
+        If keptPage IsNot Nothing AndAlso _currentResult.Pages.Contains(keptPage) Then
+            DisplaySelectedPage(keptPage)
         ElseIf selectFirstIfMissing AndAlso _currentResult.Pages.Count > 0 Then
             DisplaySelectedPage(_currentResult.Pages(0))
         Else

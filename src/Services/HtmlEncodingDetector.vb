@@ -72,10 +72,12 @@ Namespace Services
 
             If selectedEncoding Is Nothing Then
                 ' 宣言がない場合、自動判定（UTF-8を優先。不正なら旧日本語符号化へ推定差し戻し）する
-                If IsValidUtf8(rawBytes) Then
+                ' ただし ISO-2022-JP は 7 ビットのみで UTF-8 としても正しいため、そのエスケープ列を先に調べる
+                Dim legacyGuess As Encoding = GuessLegacyJapaneseEncoding(rawBytes)
+                If legacyGuess.CodePage <> 50220 AndAlso IsValidUtf8(rawBytes) Then
                     selectedEncoding = Encoding.UTF8
                 Else
-                    selectedEncoding = GuessLegacyJapaneseEncoding(rawBytes)
+                    selectedEncoding = legacyGuess
                 End If
             End If
 
@@ -143,7 +145,7 @@ Namespace Services
         End Function
 
         ''' <summary>
-        '''   文字符号化方式未指定で UTF-8 として不正なバイト列を検出した場合、
+        '''   文字符号化方式未指定の場合に、ISO-2022-JP のエスケープ列があるか、
         '''   Shift_JIS 系と EUC-JP 系のどちらがもっともらしいかを推定する。
         '''   Shift_JIS 系の 2 バイト文字列と EUC-JP 系の 2 バイト組から算出する独自推定方式。
         ''' </summary>

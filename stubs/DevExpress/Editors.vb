@@ -867,6 +867,16 @@ Namespace DevExpress.XtraEditors
             MyBase.OnTextChanged(e)
             FitHeight()
         End Sub
+
+        Protected Overrides Sub OnSizeChanged(e As EventArgs)
+            MyBase.OnSizeChanged(e)
+            FitHeight()
+        End Sub
+
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            FitHeight()
+        End Sub
     End Class
 
     ''' <summary>A Button; Appearance gives its font and colours; ImageOptions (SVG glyph) are kept without effect.</summary>

@@ -102,14 +102,17 @@ Public Class RescueServiceTests
                 "<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=EUC-JP""><title>EUCのお知らせ</title></head><body><p>お知らせ本文</p></body></html>"))
             File.WriteAllBytes(Path.Combine(root, "about", "utf8.html"), New UTF8Encoding(False).GetBytes(
                 "<html><head><title>UTF-8の案内</title></head><body><p>案内本文</p><img src=""/img/logo.png""><img src=""missing.png""></body></html>"))
+            ' ISO-2022-JP is all 7-bit, so with no charset it must not be taken for UTF-8.
+            File.WriteAllBytes(Path.Combine(root, "news", "jis.html"), Encoding.GetEncoding(50220).GetBytes(
+                "<html><head><title>JISの速報</title></head><body><p>速報本文</p></body></html>"))
 
             Dim options As New CrawlOptions With {.SourceMode = ExtractionSourceMode.OfflineFolder, .LocalRootFolder = root & Path.DirectorySeparatorChar}
             Dim result = Await New OfflineFolderScannerService().ScanFolderAsync(options, Nothing, CancellationToken.None)
 
             Assert.Equal(UrlNormalizer.NormalizeFolderPath(root), result.RootTarget)
-            Assert.Equal({"/", "/about/utf8.html", "/news/euc.html"}, result.Pages.Select(Function(p) p.RelativePath))
-            Assert.Equal({"シフトJISのトップ", "UTF-8の案内", "EUCのお知らせ"}, result.Pages.Select(Function(p) p.Title))
-            Assert.Equal({"SHIFT_JIS", "UTF-8", "EUC-JP"}, result.Pages.Select(Function(p) p.EncodingName))
+            Assert.Equal({"/", "/about/utf8.html", "/news/euc.html", "/news/jis.html"}, result.Pages.Select(Function(p) p.RelativePath))
+            Assert.Equal({"シフトJISのトップ", "UTF-8の案内", "EUCのお知らせ", "JISの速報"}, result.Pages.Select(Function(p) p.Title))
+            Assert.Equal({"SHIFT_JIS", "UTF-8", "EUC-JP", Encoding.GetEncoding(50220).WebName.ToUpperInvariant()}, result.Pages.Select(Function(p) p.EncodingName))
             Assert.Contains("日本語の本文です。", result.Pages(0).BodyText)
 
             ' The logo is found once from two pages; references outside the folder or missing are only listed.
@@ -122,7 +125,7 @@ Public Class RescueServiceTests
             Assert.Equal("元ファイル未検出", result.UniqueImages.Single(Function(i) i.SourceUrl = "missing.png").StatusMessage)
 
             Dim output = Path.Combine(temp, "out")
-            Await ExportAndCheck(result, options, output, expectedSaved:=1, expectedUnsaved:=2, expectedRawHtml:=3)
+            Await ExportAndCheck(result, options, output, expectedSaved:=1, expectedUnsaved:=2, expectedRawHtml:=4)
             Assert.Equal(PngBytes, File.ReadAllBytes(Path.Combine(output, "images", "logo.png")))
         Finally
             Directory.Delete(temp, True)
