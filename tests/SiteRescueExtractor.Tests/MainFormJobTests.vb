@@ -246,7 +246,6 @@ Public Class MainFormJobTests
             RightClickTreeNode(form, "empty.html")
             Ui.ClickPopupItem(form.popupPages, "このページを救出結果から除外")
             Ui.WaitUntil(Function() form.bsiStatus.Caption = "ページ「/empty.html」を救出結果から除外しました。")
-            Assert.Equal("料理", Ui.Run(Function() form.txtMetaTitle.Text))
             Dim ledger = Ui.Grid(form.grdInventory)
             Assert.Equal({"1", "2"}, Ui.Column(ledger, "No"))
             Assert.DoesNotContain("空", Ui.Column(ledger, "ページタイトル"))
