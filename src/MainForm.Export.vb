@@ -41,12 +41,12 @@ Partial Public Class MainForm
 
         SetBusyState(True, "救出素材を一括保存しています...")
         _cts = New CancellationTokenSource()
-        Dim primaryProgress = New Progress(Of CrawlProgressInfo)(AddressOf OnCrawlProgressReported)
+        Dim progress = New Progress(Of CrawlProgressInfo)(AddressOf OnCrawlProgressReported)
 
         Try
             ' The Progress instance was created on the UI thread, so OnCrawlProgressReported callbacks run
             ' on that thread.
-            Await _standardExporter.ExportAsync(_currentResult, outputFolderPath, exportOptions, primaryProgress, _cts.Token)
+            Await _standardExporter.ExportAsync(_currentResult, outputFolderPath, exportOptions, progress, _cts.Token)
             SetProgressValue(100)
             SetBusyState(False, "救出素材の一括保存が完了しました。")
 
@@ -74,11 +74,11 @@ Partial Public Class MainForm
             SetBusyState(False, "一括保存を中断しました。")
         Catch ex As Exception
             SetBusyState(False, "保存中にエラーが発生しました。")
-            Dim messageBuilder As String = "ファイル保存中にエラーが発生しました。"
+            Dim errorMessage As String = "ファイル保存中にエラーが発生しました。"
             If TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException Then
-                messageBuilder += Environment.NewLine + "出力先の site_inventory.csv などを Excel 等で開いている場合は、閉じてからもう一度「救出素材を一括保存」を実行してください。書き込めないフォルダーの場合は「詳細設定」で出力先を変えてください。"
+                errorMessage += Environment.NewLine + "出力先の site_inventory.csv などを Excel 等で開いている場合は、閉じてからもう一度「救出素材を一括保存」を実行してください。書き込めないフォルダーの場合は「詳細設定」で出力先を変えてください。"
             End If
-            XtraMessageBox.Show(Me, messageBuilder + Environment.NewLine + Environment.NewLine + "詳細：" + ex.Message, "保存エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(Me, errorMessage + Environment.NewLine + Environment.NewLine + "詳細：" + ex.Message, "保存エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' A fresh token source is made per export and released here, so a later cancel request
             ' has nothing to act on.

@@ -343,12 +343,12 @@ Partial Public Class MainForm
         ' check to be openable.
         Dim hasWebUrl As Boolean = Not String.IsNullOrWhiteSpace(img.SourceUrl) AndAlso
             (img.SourceUrl.StartsWith("http://", StringComparison.OrdinalIgnoreCase) OrElse img.SourceUrl.StartsWith("https://", StringComparison.OrdinalIgnoreCase))
-        Dim isOpenableLocal As Boolean = hasWebUrl OrElse IsOpenableLocalImage(img)
+        Dim canOpenImage As Boolean = hasWebUrl OrElse IsOpenableLocalImage(img)
         ' A single image can be saved either from downloaded bytes or from an openable local
         ' source file.
         Dim canSaveSingleImage As Boolean = (img.ImageData IsNot Nothing AndAlso img.ImageData.Length > 0) OrElse IsOpenableLocalImage(img)
 
-        bbiImgOpenUrl.Enabled = isOpenableLocal
+        bbiImgOpenUrl.Enabled = canOpenImage
         bbiImgCopyUrl.Enabled = Not String.IsNullOrWhiteSpace(img.SourceUrl)
         bbiImgCopyFileName.Enabled = Not String.IsNullOrWhiteSpace(img.SavedFileName)
         bbiImgCopyAlt.Enabled = Not String.IsNullOrWhiteSpace(img.AltText)

@@ -402,16 +402,16 @@ Partial Public Class MainForm
 
         ' UniqueImages keeps only image instances still referenced by a remaining page. An image
         ' shared with another page survives, and Where keeps the original order.
-        Dim remainingImageIds As New HashSet(Of Models.ImageAsset)()
+        Dim remainingImages As New HashSet(Of Models.ImageAsset)()
         For Each page As PageAsset In _currentResult.Pages
             If page.Images IsNot Nothing Then
                 For Each img As Models.ImageAsset In page.Images
-                    remainingImageIds.Add(img)
+                    remainingImages.Add(img)
                 Next
             End If
         Next
 
-        _currentResult.UniqueImages = _currentResult.UniqueImages.Where(Function(img) remainingImageIds.Contains(img)).ToList()
+        _currentResult.UniqueImages = _currentResult.UniqueImages.Where(Function(img) remainingImages.Contains(img)).ToList()
 
         If _currentResult.Pages.Count > 0 Then
             ' Selects the page that moved into the removed slot, or the new last page when the

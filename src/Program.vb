@@ -71,24 +71,24 @@ Public Module Program
                 End If
             Next
 
-            Dim baseWorkingDirectory As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "libs")
+            Dim libsDirectory As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "libs")
             ' Satellite lookup order for culture ja-JP: libs\ja-JP\Name.dll, then
             ' libs\ja\Name.dll. If neither exists, returns Nothing.
             If requestedAssembly.CultureInfo IsNot Nothing AndAlso Not String.IsNullOrEmpty(requestedAssembly.CultureInfo.Name) Then
-                Dim cultureDirectory As String = Path.Combine(baseWorkingDirectory, requestedAssembly.CultureInfo.Name, requestedAssembly.Name & ".dll")
-                If File.Exists(cultureDirectory) Then
-                    Return Assembly.LoadFrom(cultureDirectory)
+                Dim cultureAssemblyPath As String = Path.Combine(libsDirectory, requestedAssembly.CultureInfo.Name, requestedAssembly.Name & ".dll")
+                If File.Exists(cultureAssemblyPath) Then
+                    Return Assembly.LoadFrom(cultureAssemblyPath)
                 End If
 
-                Dim neutralDirectory As String = Path.Combine(baseWorkingDirectory, requestedAssembly.CultureInfo.TwoLetterISOLanguageName, requestedAssembly.Name & ".dll")
-                If File.Exists(neutralDirectory) Then
-                    Return Assembly.LoadFrom(neutralDirectory)
+                Dim neutralCultureAssemblyPath As String = Path.Combine(libsDirectory, requestedAssembly.CultureInfo.TwoLetterISOLanguageName, requestedAssembly.Name & ".dll")
+                If File.Exists(neutralCultureAssemblyPath) Then
+                    Return Assembly.LoadFrom(neutralCultureAssemblyPath)
                 End If
 
                 Return Nothing
             End If
 
-            Dim filePath As String = Path.Combine(baseWorkingDirectory, requestedAssembly.Name & ".dll")
+            Dim filePath As String = Path.Combine(libsDirectory, requestedAssembly.Name & ".dll")
             If File.Exists(filePath) Then
                 Return Assembly.LoadFrom(filePath)
             End If

@@ -83,7 +83,6 @@ Namespace Services
                         End If
                         cleanPath = Uri.UnescapeDataString(cleanPath)
 
-                        Dim bodyH As String = String.Empty
                         Dim candidateKey As String = referenceUrl
                         Dim localFullPath As String = String.Empty
 
@@ -106,33 +105,33 @@ Namespace Services
                                 ' GetFullPath collapses ".." segments, so the inside-folder check
                                 ' sees the real target; "../../x.png" can land outside the root
                                 ' and is then excluded.
-                                bodyH = System.IO.Path.GetFullPath(combinedPath)
-                                candidateKey = bodyH
+                                localFullPath = System.IO.Path.GetFullPath(combinedPath)
+                                candidateKey = localFullPath
                             Catch
                                 ' If the path cannot be built, the key stays the raw reference and
                                 ' the item is classed by its "http" prefix only.
-                                bodyH = String.Empty
+                                localFullPath = String.Empty
                             End Try
                         End If
 
                         Dim knownItem As ImageAsset = Nothing
                         If Not normalizedKeyMap.TryGetValue(candidateKey, knownItem) Then
 
-                            Dim hasPath = Not String.IsNullOrEmpty(bodyH)
-                            Dim pathInsideFolder = hasPath AndAlso UrlNormalizer.IsPathInsideFolder(bodyH, rootNorm)
-                            Dim physExists = pathInsideFolder AndAlso System.IO.File.Exists(bodyH)
-                            Dim validExt = UrlNormalizer.IsSupportedImageExtension(bodyH)
-                            Dim paramsResolved = physExists AndAlso validExt
+                            Dim hasPath = Not String.IsNullOrEmpty(localFullPath)
+                            Dim pathInsideFolder = hasPath AndAlso UrlNormalizer.IsPathInsideFolder(localFullPath, rootNorm)
+                            Dim physExists = pathInsideFolder AndAlso System.IO.File.Exists(localFullPath)
+                            Dim validExt = UrlNormalizer.IsSupportedImageExtension(localFullPath)
+                            Dim fileResolved = physExists AndAlso validExt
 
                             Dim baseName As String
                             Dim resolvedName As String
-                            If paramsResolved Then
+                            If fileResolved Then
                                 ' Only files that resolved reserve a unique saved name; unresolved
                                 ' entries keep the base name and reserve nothing.
-                                baseName = UrlNormalizer.SanitizeImageFileName(bodyH, String.Empty, False)
+                                baseName = UrlNormalizer.SanitizeImageFileName(localFullPath, String.Empty, False)
                                 resolvedName = UrlNormalizer.EnsureUniqueFileName(baseName, usedFileNames)
                             Else
-                                baseName = UrlNormalizer.SanitizeImageFileName(If(hasPath, bodyH, referenceUrl), String.Empty, True)
+                                baseName = UrlNormalizer.SanitizeImageFileName(If(hasPath, localFullPath, referenceUrl), String.Empty, True)
                                 resolvedName = baseName
                             End If
 
@@ -142,12 +141,12 @@ Namespace Services
                                 .OriginalFileName = baseName,
                                 .SavedFileName = resolvedName,
                                 .AltText = img.AltText,
-                                .LocalSourceFilePath = If(paramsResolved, bodyH, String.Empty),
+                                .LocalSourceFilePath = If(fileResolved, localFullPath, String.Empty),
                                 .ReferrerPageUrl = page.Url
                             }
 
-                            If paramsResolved Then
-                                Dim fileNfo As New System.IO.FileInfo(bodyH)
+                            If fileResolved Then
+                                Dim fileNfo As New System.IO.FileInfo(localFullPath)
                                 knownItem.FileSizeBytes = fileNfo.Length
                                 If collectImages Then
                                     knownItem.IsDownloaded = True

@@ -132,7 +132,7 @@ Namespace Services
 
                     ' The status is checked only after the body read. An oversized error body is
                     ' logged as a skip, not stored as a fetch-error page.
-                    Dim readSucceeded As Boolean = response.IsSuccessStatusCode
+                    Dim isSuccessStatus As Boolean = response.IsSuccessStatusCode
 
                     Dim htmlBytes As Byte() =
                         Await HttpBodyReader.ReadAllBytesAsync(
@@ -150,7 +150,7 @@ Namespace Services
                     Dim normalizedUrl As String = UrlNormalizer.CanonicalizeUri(finalUri)
                     Dim relativePath As String = UrlNormalizer.GetRelativePathFromUrl(normalizedUrl)
 
-                    If Not readSucceeded Then
+                    If Not isSuccessStatus Then
                         ' HTTPエラーステータスの場合は本文抽出をスキップし、取得エラーとして記録する
                         Dim failedPage As New PageAsset With {
                             .Url = normalizedUrl,
@@ -180,15 +180,15 @@ Namespace Services
                 Throw
             Catch ex As Exception
                 ' 通信失敗（タイムアウト含む）は例外を投げず、取得エラー相当の行を残して継続する
-                Dim normalizedUrl2 As String = UrlNormalizer.CanonicalizeUri(targetUri)
+                Dim normalizedUrl As String = UrlNormalizer.CanonicalizeUri(targetUri)
                 ' The URL comes from targetUri because no final URI is known once the request
                 ' fails. An HttpClient timeout arrives as OperationCanceledException with the user
                 ' token not set. It skips the rethrow filter and is recorded here as タイムアウト, and
                 ' crawling continues.
-                Dim relativePath2 As String = UrlNormalizer.GetRelativePathFromUrl(normalizedUrl2)
+                Dim relativePath As String = UrlNormalizer.GetRelativePathFromUrl(normalizedUrl)
                 Dim errorPage As New PageAsset With {
-                    .Url = normalizedUrl2,
-                    .RelativePath = relativePath2,
+                    .Url = normalizedUrl,
+                    .RelativePath = relativePath,
                     .Title = "(通信エラー: " & HttpBodyReader.DescribeError(ex, httpClient.Timeout) & ")",
                     .StatusCode = 0,
                     .StatusText = If(HttpBodyReader.IsTimeout(ex), "タイムアウト", "通信エラー")
