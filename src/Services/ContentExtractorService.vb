@@ -253,7 +253,7 @@ Namespace Services
                     bucket.Add(child)
                     Continue For
                 End If
-                If child.NodeType <> HtmlNodeType.[Element] Then
+                If child.NodeType <> HtmlNodeType.Element Then
                     Continue For
                 End If
                 Dim tag As String = child.Name
@@ -403,7 +403,7 @@ Namespace Services
                 Return
             End If
 
-            If node.NodeType <> HtmlNodeType.[Element] Then
+            If node.NodeType <> HtmlNodeType.Element Then
                 For Each child As HtmlNode In node.ChildNodes
                     BuildCleanTextRecursive(child, plainSb, structuredSb)
                 Next
@@ -481,8 +481,7 @@ Namespace Services
             For Each line As String In lines
                 ' Every line is trimmed, so whitespace-only lines become empty before blank lines
                 ' are collapsed.
-                Dim l As String = line.Trim()
-                sb.AppendLine(l)
+                sb.AppendLine(line.Trim())
             Next
             Dim result As String = sb.ToString()
             ' Three or more line breaks collapse to a single blank line. Example: "a\n\n\n\nb"
