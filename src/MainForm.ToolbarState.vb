@@ -67,7 +67,7 @@ Partial Public Class MainForm
         AssignBarIcon(bbiImgCopyFileName, SvgIconCatalog.Copy, glyphSize)   ' ファイル名をコピー
         AssignBarIcon(bbiImgCopyAlt, SvgIconCatalog.FileText, glyphSize)   ' 代替テキストをコピー
         AssignBarIcon(bbiImgSaveSingle, SvgIconCatalog.ImageAssetIcon, glyphSize)   ' 画像を名前を付けて保存...
-        AssignBarIcon(bbiImgRemove, SvgIconCatalog.TrashDanger, glyphSize)   ' 選択ファイルをプレビューから除く
+        AssignBarIcon(bbiImgRemove, SvgIconCatalog.TrashDanger, glyphSize)   ' この画像をリストから除外
         ' - 一覧
         AssignBarIcon(bbiHeadingCopySelected, SvgIconCatalog.Copy, glyphSize)   ' 選択された項目をコピー
         AssignBarIcon(bbiHeadingCopyAll, SvgIconCatalog.HeadingOutline, glyphSize)   ' すべてコピー
@@ -307,7 +307,7 @@ Partial Public Class MainForm
         bbiOpenPageInBrowser.Enabled = canOpenPageTarget
         bbiRemovePage.Enabled = If(_isBusy OrElse Not hasResults, False, hasPageSelection)
 
-        ' 実行ログBarCheckItem
+        ' 実行ログ
         bbiShowRawHtmlLogs.Enabled = hasProcessLogs
 
         ' サイト構造の操作

@@ -3,7 +3,7 @@ Namespace Models
     ''' <summary>
     ''' 1ページぶんの抽出結果を表すモデルです。
     ''' ファイル名（Flat パス）のままではなく、
-    ''' ・管理用：侍_グループ_詳細（Index/NodeId/ParentNodeId/DisplaySegment）
+    ''' ・管理用：Index/NodeId/ParentNodeId/DisplaySegment
     ''' ・サイト再現用：Url/RelativePath
     ''' を両立して保持します。
     ''' </summary>
@@ -11,13 +11,12 @@ Namespace Models
 
         ''' <summary>
         ''' サイト内での何番目のページか（1 始まり）。
-        ''' 管理定規の No に対応します。
+        ''' 管理台帳の No に対応します。
         ''' </summary>
         Public Property Index As Integer = 0
 
         ''' <summary>
-        ''' 安定識別子（例：page_0001）。
-        ''' 現段階では "page_0001" 連番。
+        ''' 安定識別子（例：/、/menu/、/menu/a.html）。RelativePath から決まります。
         ''' </summary>
         Public Property NodeId As String = String.Empty
 
@@ -28,8 +27,7 @@ Namespace Models
         Public Property ParentNodeId As String = String.Empty
 
         ''' <summary>
-        ''' 一覧やメニューで表示する短い名前（現段階ではタイトル相当）。
-        ''' 将来的にメニュー名へ差し替え可能。
+        ''' ツリーで表示する短い名前（ファイル名、またはフォルダ名＋"/"）。
         ''' </summary>
         Public Property DisplaySegment As String = String.Empty
 
@@ -44,7 +42,7 @@ Namespace Models
         Public Property RelativePath As String = "/"
 
         ''' <summary>
-        ''' リンク経由で到達した階層。ルートを 0 とする想定。
+        ''' パス上の階層。ルートを 0 とします。
         ''' </summary>
         Public Property Depth As Integer = 0
 

@@ -7,7 +7,7 @@ Namespace Services
     '''   優先順位の高い順で以下の手段を行う。
     '''   <list type="number">
     '''     <item>BOM（Byte Order Mark)が存在するか検査</item>
-    '''     <item>先頭4KB以内の&lt;meta charset&gt;、または文書型宣言XML(&lt;?xml encoding=?&gt;) を読み取る</item>
+    '''     <item>先頭4KB以内の&lt;meta charset&gt;、または XML 宣言(&lt;?xml encoding=?&gt;) を読み取る</item>
     '''     <item>HTTP の Content-Type で指定されていること</item>
     '''     <item>UTF-8 かそれ以外(日本語)に仮定</item>
     '''   </list>

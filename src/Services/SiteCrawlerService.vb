@@ -30,7 +30,7 @@ Namespace Services
         ''' <summary>robots.txt 本体の読み込み上限（512KB）。</summary>
         Private Const MaxRobotsBytes As Long = 512 * 1024
 
-        ''' <summary>本文抽出・エンコード判定・相対パス計算を担うサービス。</summary>
+        ''' <summary>本文抽出を担うサービス。</summary>
         Private ReadOnly _extractor As New ContentExtractorService()
 
         ''' <summary>オンライン画像の収集を担うサービス。</summary>

@@ -86,10 +86,6 @@ Namespace Utils
             End Try
         End Sub
 
-        ''' <summary>
-        ''' アプリケーション／関連フォームのタイトルバーに表示するアイコン。
-        ''' 埋め込みリソース（XXX.app.ico）を優先、なければ実行ファイルから関連付けアイコンを取得する。
-        ''' </summary>
         Private Shared ReadOnly _iconLock As New Object()
         ''' <summary>
         ''' The same Icon instance is returned to every caller, so callers must not dispose it.
@@ -101,6 +97,10 @@ Namespace Utils
         ''' </summary>
         Private Shared _iconLoadAttempted As Boolean = False
 
+        ''' <summary>
+        ''' アプリケーション／関連フォームのタイトルバーに表示するアイコン。
+        ''' 埋め込みリソース（XXX.app.ico）を優先、なければ実行ファイルから関連付けアイコンを取得する。
+        ''' </summary>
         Public Shared Function GetApplicationIcon() As Icon
             ' The lock keeps concurrent first calls from loading or caching the icon twice.
             SyncLock _iconLock
